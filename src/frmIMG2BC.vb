@@ -61,7 +61,7 @@ Public Class frmIMG2BC
                     ' Matches only files directly in the chosen folder whose name is all digits,
                     ' any case of .img, e.g. "C:\Tiles\12345678.img" but not "C:\Tiles\map1.img"
                     ' or a file in a subfolder.
-                    mMatch = Regex.Match(sTemp, Regex.Escape(sSelectedPath) & "\\([0-9]+)\.img$", RegexOptions.IgnoreCase)
+                    mMatch = Regex.Match(sTemp, Regex.Escape(sSelectedPath) & "[\\/]([0-9]+)\.img$", RegexOptions.IgnoreCase)
 
                     If mMatch.Success Then
 
@@ -154,6 +154,7 @@ Public Class frmIMG2BC
 
         If Not reg Is Nothing Then
             strSubKeyNames = reg.GetSubKeyNames()
+            Array.Sort(strSubKeyNames)
 
             If strSubKeyNames.GetLength(0) > 0 Then
                 ' The new product code is the last listed subkey name plus one, e.g. a last key
