@@ -11,10 +11,11 @@ Module cgpsmapper
         Dim tiles As New List(Of String)
 
         For Each line As String In File.ReadAllLines(args(args.Length - 1))
+            Dim iEquals As Integer = line.IndexOf("="c)
             If line.StartsWith("IMG=") Then
                 tiles.Add(line.Substring(4))
-            ElseIf line.Contains("=") Then
-                mapValues(line.Substring(0, line.IndexOf("="c))) = line.Substring(line.IndexOf("="c) + 1)
+            ElseIf iEquals > 0 Then
+                mapValues(line.Substring(0, iEquals)) = line.Substring(iEquals + 1)
             End If
         Next
 
