@@ -31,6 +31,8 @@ Public Class frmIMG2BC
             ' application.
             Me.Close()
 
+        Else
+            regDefaultBaseCamp.Close()
         End If
     End Sub
 
@@ -146,6 +148,7 @@ Public Class frmIMG2BC
                             MessageBoxIcon.Error)
 
             Application.Exit()
+            Exit Sub
 
         End Try
 
@@ -154,7 +157,7 @@ Public Class frmIMG2BC
 
         If Not reg Is Nothing Then
             strSubKeyNames = reg.GetSubKeyNames()
-            Array.Sort(strSubKeyNames)
+            Array.Sort(strSubKeyNames, Function(x, y) CInt(x).CompareTo(CInt(y)))
 
             If strSubKeyNames.GetLength(0) > 0 Then
                 ' The new product code is the last listed subkey name plus one, e.g. a last key
@@ -163,6 +166,7 @@ Public Class frmIMG2BC
             Else
                 iProductCode = 1001
             End If
+            reg.Close()
         Else
                 iProductCode = 1001
         End If
@@ -175,7 +179,7 @@ Public Class frmIMG2BC
             sTempMapName = Mid(Replace(tbxMapName.Text, " ", ""), 1, 8)
 
             'create mp-file
-            Dim mapfile As StreamWriter = New StreamWriter(Path.GetTempPath & "IMG2BC\img2bc.mp")
+            Dim mapfile As StreamWriter = New StreamWriter(Path.GetTempPath & "IMG2BC\img2bc.mp", False, System.Text.Encoding.GetEncoding(1252))
 
             ' The three display names keep the full text with spaces; only FileName uses the
             ' shortened name.
@@ -209,6 +213,7 @@ Public Class frmIMG2BC
             MessageBox.Show("Could not create file.", "IMG2BC", _
                        MessageBoxButtons.OK, _
                        MessageBoxIcon.Error)
+            Exit Sub
 
         End Try
 
@@ -233,11 +238,11 @@ Public Class frmIMG2BC
         'copy *.img from temp folder 2 selected tile 
         Try
 
-            'move files
-            File.Move(Path.GetTempPath & "IMG2BC\" & sTempMapName & ".img", sSelectedPath & "\" & sTempMapName & ".img")
-            ' The compiler names its output after FileName= in the map file, so both moves must
+            'copy files, overwriting those of an earlier run with the same map name
+            File.Copy(Path.GetTempPath & "IMG2BC\" & sTempMapName & ".img", sSelectedPath & "\" & sTempMapName & ".img", True)
+            ' The compiler names its output after FileName= in the map file, so both copies must
             ' use the same sTempMapName.
-            File.Move(Path.GetTempPath & "IMG2BC\" & sTempMapName & ".tdb", sSelectedPath & "\" & sTempMapName & ".tdb")
+            File.Copy(Path.GetTempPath & "IMG2BC\" & sTempMapName & ".tdb", sSelectedPath & "\" & sTempMapName & ".tdb", True)
 
         Catch except As Exception
             MessageBox.Show("Cannot access selected tile directory." & vbCrLf & _
@@ -246,6 +251,7 @@ Public Class frmIMG2BC
                             MessageBoxIcon.Error)
 
             Application.Exit()
+            Exit Sub
 
         End Try
 
@@ -254,7 +260,7 @@ Public Class frmIMG2BC
 
             'create new seubkey path
             Registry.LocalMachine.CreateSubKey(GetRegistryRoot() & _
-                "\Mapsource\Products\" & iProductCode.ToString)
+                "\Mapsource\Products\" & iProductCode.ToString).Close()
 
             'open new subkey
             regNewEntry = Registry.LocalMachine.OpenSubKey( _
@@ -266,6 +272,7 @@ Public Class frmIMG2BC
             ' LOC is the folder with a trailing backslash, while TDB and BMAP are full file paths
             ' inside it.
             regNewEntry.SetValue("LOC", sSelectedPath & "\")
+            regNewEntry.Close()
 
         Catch except As Exception
             MessageBox.Show("Cannot access Windows Registry." & vbCrLf & _

@@ -12,6 +12,7 @@ Public Class frmIMG2BCTests
         Registry.LocalMachine.CreateSubKey(sGarmin & "\BaseCamp")
         Registry.LocalMachine.DeleteSubKeyTree(sGarmin & "\Mapsource", False)
         WriteFiles(sTileFolder, "11111111.img", "22222222.IMG", "map1.img", "sub/33333333.img")
+        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -43,6 +44,8 @@ Public Class frmIMG2BCTests
         tmrAnswer.Start()
         click()
         tmrAnswer.Stop()
+        ' Takes the quit message that Application.Exit leaves behind, which would end the next dialog at once.
+        Application.DoEvents()
         Return lstTexts
     End Function
 
@@ -57,7 +60,6 @@ Public Class frmIMG2BCTests
     End Function
 
     Private Function Integrate(ByVal sMapName As String) As List(Of String)
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
         Dim frm As frmIMG2BC = ShowForm()
         ChooseFolder(frm, sTileFolder)
         frm.tbxMapName.Text = sMapName
@@ -119,11 +121,29 @@ Public Class frmIMG2BCTests
         Assert.Equal(sTileFolder & "\MyAlpsMa.img", regProduct.GetValue("BMAP"))
         Assert.Equal(sTileFolder & "\", regProduct.GetValue("LOC"))
         Assert.False(Directory.Exists(Path.GetTempPath() & "IMG2BC"))
+
+        Assert.Empty(Integrate("My Alps Map"))
+        Assert.Contains("ProductCode=1002", File.ReadAllLines(Path.Combine(sTileFolder, "MyAlpsMa.tdb")))
+    End Sub
+
+    <Fact>
+    Public Sub Integrate_StopsAtAFailedStep()
+        Environment.CurrentDirectory = sTileFolder
+        Assert.StartsWith("Cannot access Temp directory.", Assert.Single(Integrate("Alps")))
+
+        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+        WriteFiles(sTileFolder & "/gone", "12345678.img")
+        Dim frm As frmIMG2BC = ShowForm()
+        ChooseFolder(frm, sTileFolder & "/gone")
+        Directory.Delete(sTileFolder & "/gone", True)
+        frm.tbxMapName.Text = "Alps"
+        Assert.StartsWith("Cannot access selected tile directory.", Assert.Single(Answering(AddressOf frm.btnIntegrateToBC.PerformClick)))
+        Assert.Null(Registry.LocalMachine.OpenSubKey(sGarmin & "\Mapsource\Products"))
     End Sub
 
     <Fact>
     Public Sub Integrate_TakesTheCodeAfterTheHighestRegistered()
-        For iCode As Integer = 1001 To 1009
+        For iCode As Integer = 999 To 1009
             Registry.LocalMachine.CreateSubKey(sGarmin & "\Mapsource\Products\" & iCode).SetValue("LOC", "map " & iCode)
         Next
 
@@ -131,7 +151,7 @@ Public Class frmIMG2BCTests
 
         Dim regProducts As RegistryKey = Registry.LocalMachine.OpenSubKey(sGarmin & "\Mapsource\Products")
         Assert.Equal(sTileFolder & "\", regProducts.OpenSubKey("1010").GetValue("LOC"))
-        For iCode As Integer = 1001 To 1009
+        For iCode As Integer = 999 To 1009
             Assert.Equal("map " & iCode, regProducts.OpenSubKey(CStr(iCode)).GetValue("LOC"))
         Next
     End Sub
