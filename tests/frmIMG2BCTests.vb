@@ -128,16 +128,15 @@ Public Class frmIMG2BCTests
 
     <Fact>
     Public Sub Integrate_StopsAtAFailedStep()
-        Environment.CurrentDirectory = sTileFolder
-        Assert.StartsWith("Cannot access Temp directory.", Assert.Single(Integrate("Alps")))
-
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
         WriteFiles(sTileFolder & "/gone", "12345678.img")
         Dim frm As frmIMG2BC = ShowForm()
         ChooseFolder(frm, sTileFolder & "/gone")
         Directory.Delete(sTileFolder & "/gone", True)
         frm.tbxMapName.Text = "Alps"
         Assert.StartsWith("Cannot access selected tile directory.", Assert.Single(Answering(AddressOf frm.btnIntegrateToBC.PerformClick)))
+
+        Environment.CurrentDirectory = sTileFolder
+        Assert.StartsWith("Cannot access Temp directory.", Assert.Single(Integrate("Alps")))
         Assert.Null(Registry.LocalMachine.OpenSubKey(sGarmin & "\Mapsource\Products"))
     End Sub
 
