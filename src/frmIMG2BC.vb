@@ -124,7 +124,7 @@ Public Class frmIMG2BC
         'create img2bc.mp using List
         '
 
-        Dim mp As Process
+        Dim prcCGPSmapper As Process
         Dim sTmpIMGFileName As String = Nothing
         Dim sTempMapName As String = Nothing
         Dim iProductCode As Integer = 1
@@ -218,9 +218,9 @@ Public Class frmIMG2BC
         End Try
 
         'cgpsmapper starten
-        mp = New Process
+        prcCGPSmapper = New Process
 
-        With mp
+        With prcCGPSmapper
 
             .StartInfo.FileName = Path.GetTempPath & "IMG2BC\cgpsmapper.exe"
             .StartInfo.WorkingDirectory = Path.GetTempPath & "IMG2BC"
