@@ -126,7 +126,7 @@ Public Class frmIMG2BC
 
         Dim prcCGPSmapper As Process
         Dim sTmpIMGFileName As String = Nothing
-        Dim sTempMapName As String = Nothing
+        Dim sMapFileName As String = Nothing
         Dim iProductCode As Integer = 1
         Dim strSubKeyNames() As String
         Dim regNewEntry As RegistryKey
@@ -176,7 +176,7 @@ Public Class frmIMG2BC
         Try
 
             'filename 4 map (cut off to 8 letters)
-            sTempMapName = Mid(Replace(tbxMapName.Text, " ", ""), 1, 8)
+            sMapFileName = Mid(Replace(tbxMapName.Text, " ", ""), 1, 8)
 
             'create mp-file
             Dim mapfile As StreamWriter = New StreamWriter(Path.GetTempPath & "IMG2BC\img2bc.mp", False, System.Text.Encoding.GetEncoding(1252))
@@ -185,7 +185,7 @@ Public Class frmIMG2BC
             ' shortened name.
             mapfile.Write( _
                     "[MAP]" & vbCrLf & _
-                    "FileName=" & sTempMapName & vbCrLf & _
+                    "FileName=" & sMapFileName & vbCrLf & _
                     "MapVersion=100" & vbCrLf & _
                     "CodePage=1252" & vbCrLf & _
                     "ProductCode=" & iProductCode.ToString & vbCrLf & _
@@ -239,10 +239,10 @@ Public Class frmIMG2BC
         Try
 
             'copy files, overwriting those of an earlier run with the same map name
-            File.Copy(Path.GetTempPath & "IMG2BC\" & sTempMapName & ".img", sSelectedPath & "\" & sTempMapName & ".img", True)
+            File.Copy(Path.GetTempPath & "IMG2BC\" & sMapFileName & ".img", sSelectedPath & "\" & sMapFileName & ".img", True)
             ' The compiler names its output after FileName= in the map file, so both copies must
-            ' use the same sTempMapName.
-            File.Copy(Path.GetTempPath & "IMG2BC\" & sTempMapName & ".tdb", sSelectedPath & "\" & sTempMapName & ".tdb", True)
+            ' use the same sMapFileName.
+            File.Copy(Path.GetTempPath & "IMG2BC\" & sMapFileName & ".tdb", sSelectedPath & "\" & sMapFileName & ".tdb", True)
 
         Catch except As Exception
             MessageBox.Show("Cannot access selected tile directory." & vbCrLf & _
@@ -267,8 +267,8 @@ Public Class frmIMG2BC
                 GetRegistryRoot() & "\Mapsource\Products\" & iProductCode.ToString, True)
 
             'Setzen der Registry Einträge
-            regNewEntry.SetValue("TDB", sSelectedPath & "\" & sTempMapName & ".tdb")
-            regNewEntry.SetValue("BMAP", sSelectedPath & "\" & sTempMapName & ".img")
+            regNewEntry.SetValue("TDB", sSelectedPath & "\" & sMapFileName & ".tdb")
+            regNewEntry.SetValue("BMAP", sSelectedPath & "\" & sMapFileName & ".img")
             ' LOC is the folder with a trailing backslash, while TDB and BMAP are full file paths
             ' inside it.
             regNewEntry.SetValue("LOC", sSelectedPath & "\")
